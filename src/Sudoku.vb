@@ -55,7 +55,7 @@ Public Class Sudoku
   Private firstKnownCell As SudCell
   Private firstKnownDomain As Domain
 
-  Default ReadOnly Property Puzzle(ByVal row As Short, ByVal col As Short) As SudCell
+  Default ReadOnly Property Grid(ByVal row As Short, ByVal col As Short) As SudCell
     Get
       Return pPuzzle(row, col)
     End Get

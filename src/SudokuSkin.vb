@@ -350,6 +350,15 @@ Public Class SkinComponent
         If Not pSourceRect.IsEmpty Then ret &= " sourcerect='" & XMLFunctions.RectToString(pSourceRect) & "'"
         Return ret
     End Function
+    ''' <summary>
+    ''' Fonts are written as the invariant text of FontConverter, e.g. "Tahoma, 12pt, style=Bold".
+    ''' </summary>
+    Protected Shared Function StringToFont(ByVal text As String) As Font
+        Return CType(New FontConverter().ConvertFromInvariantString(text), Font)
+    End Function
+    Protected Shared Function FontToString(ByVal f As Font) As String
+        Return New FontConverter().ConvertToInvariantString(f)
+    End Function
 
 End Class
 Public Class SkinCanvas
@@ -521,5 +530,189 @@ Public Class SkinGrid
                              & " thickcolor='" & XMLFunctions.ColorToString(pThickLineColor) & "'>"
         ret &= pCells.XML & "</Grid>"
         Return ret
+    End Function
+End Class
+''' <summary>
+''' The grid's cells. Size is the cell's width in pixels, so 26 fills a 240-pixel grid. The
+''' number images are cut from the canvas by their Number elements when UseImages is set.
+''' </summary>
+Public Class SkinCell
+    Inherits SkinComponent
+    Private pInputColor As Color = Color.Blue
+    Private pFixedColor As Color = Color.Black
+    Private pHiLiteColor As Color = Color.Red
+    Private pOpponentColor As Color = Color.Gray
+    Private pPossibColor As Color = Color.DarkGray
+    Private pTxtFont As Font = New Font("Tahoma", 12, FontStyle.Bold)
+    Private pPossibFont As Font = New Font("Tahoma", 6, FontStyle.Regular)
+    Private pUseImages As Boolean
+    Private pNumberImages(8) As SkinComponent
+
+    Public Shadows ReadOnly Property Size() As Short
+        Get
+            Return CShort(MyBase.Size.Width)
+        End Get
+    End Property
+    Public Property InputColor() As Color
+        Get
+            Return pInputColor
+        End Get
+        Set(ByVal Value As Color)
+            pInputColor = Value
+        End Set
+    End Property
+    Public Property FixedColor() As Color
+        Get
+            Return pFixedColor
+        End Get
+        Set(ByVal Value As Color)
+            pFixedColor = Value
+        End Set
+    End Property
+    Public Property HiLiteColor() As Color
+        Get
+            Return pHiLiteColor
+        End Get
+        Set(ByVal Value As Color)
+            pHiLiteColor = Value
+        End Set
+    End Property
+    Public Property OpponentColor() As Color
+        Get
+            Return pOpponentColor
+        End Get
+        Set(ByVal Value As Color)
+            pOpponentColor = Value
+        End Set
+    End Property
+    Public ReadOnly Property PossibColor() As Color
+        Get
+            Return pPossibColor
+        End Get
+    End Property
+    Public ReadOnly Property TxtFont() As Font
+        Get
+            Return pTxtFont
+        End Get
+    End Property
+    Public ReadOnly Property PossibFont() As Font
+        Get
+            Return pPossibFont
+        End Get
+    End Property
+    Public ReadOnly Property UseImages() As Boolean
+        Get
+            Return pUseImages
+        End Get
+    End Property
+    Public ReadOnly Property NumberImages() As SkinComponent()
+        Get
+            Return pNumberImages
+        End Get
+    End Property
+
+    Public Sub New(ByVal skin As SudokuSkin, ByVal node As XmlElement)
+        MyBase.New(skin, node)
+        Dim i As Short
+        Dim numberNodes As XmlNodeList = Nothing
+        If Not node Is Nothing Then
+            If node.HasAttribute("inputcolor") Then pInputColor = XMLFunctions.ConvertToColor(node.GetAttribute("inputcolor"))
+            If node.HasAttribute("fixedcolor") Then pFixedColor = XMLFunctions.ConvertToColor(node.GetAttribute("fixedcolor"))
+            If node.HasAttribute("hilitecolor") Then pHiLiteColor = XMLFunctions.ConvertToColor(node.GetAttribute("hilitecolor"))
+            If node.HasAttribute("oppcolor") Then pOpponentColor = XMLFunctions.ConvertToColor(node.GetAttribute("oppcolor"))
+            If node.HasAttribute("possibcolor") Then pPossibColor = XMLFunctions.ConvertToColor(node.GetAttribute("possibcolor"))
+            If node.HasAttribute("font") Then pTxtFont = StringToFont(node.GetAttribute("font"))
+            If node.HasAttribute("possibfont") Then pPossibFont = StringToFont(node.GetAttribute("possibfont"))
+            pUseImages = XMLFunctions.GetBoolAttrib(node, "useimages")
+            numberNodes = node.SelectNodes("Number")
+        End If
+        ' Number elements missing from the XML give parts without an image.
+        For i = 0 To 8
+            If Not numberNodes Is Nothing AndAlso i < numberNodes.Count Then
+                pNumberImages(i) = New SkinComponent(skin, CType(numberNodes(i), XmlElement))
+            Else
+                pNumberImages(i) = New SkinComponent(skin, Nothing)
+            End If
+        Next
+    End Sub
+
+    Public Function XML() As String
+        Dim ret As String = "<Cells " & XMLAttribs() _
+                             & " inputcolor='" & XMLFunctions.ColorToString(pInputColor) & "'" _
+                             & " fixedcolor='" & XMLFunctions.ColorToString(pFixedColor) & "'" _
+                             & " hilitecolor='" & XMLFunctions.ColorToString(pHiLiteColor) & "'" _
+                             & " oppcolor='" & XMLFunctions.ColorToString(pOpponentColor) & "'" _
+                             & " possibcolor='" & XMLFunctions.ColorToString(pPossibColor) & "'" _
+                             & " font='" & FontToString(pTxtFont) & "' possibfont='" & FontToString(pPossibFont) & "'"
+        If pUseImages Then ret &= " useimages='True'"
+        ret &= ">"
+        For Each num As SkinComponent In pNumberImages
+            If Not num.SourceRect.IsEmpty Then ret &= "<Number size='" & XMLFunctions.SizeToString(num.Size) _
+                & "' sourcerect='" & XMLFunctions.RectToString(num.SourceRect) & "'/>"
+        Next
+        Return ret & "</Cells>"
+    End Function
+End Class
+''' <summary>
+''' The strip of ten input slots under the grid: digits 1 to 9 in Font, then the eraser.
+''' </summary>
+Public Class SkinInputPanel
+    Inherits SkinComponent
+    Private pHiLiteColor As Color = Color.Red
+    Private pUseImages As Boolean
+    Private pFont As Font = New Font("Tahoma", 10, FontStyle.Bold)
+
+    Public ReadOnly Property HiLiteColor() As Color
+        Get
+            Return pHiLiteColor
+        End Get
+    End Property
+    Public ReadOnly Property UseImages() As Boolean
+        Get
+            Return pUseImages
+        End Get
+    End Property
+    Public ReadOnly Property Font() As Font
+        Get
+            Return pFont
+        End Get
+    End Property
+
+    Public Sub New(ByVal skin As SudokuSkin, ByVal node As XmlElement)
+        MyBase.New(skin, node)
+        If node Is Nothing Then Exit Sub
+        If node.HasAttribute("hilitecolor") Then pHiLiteColor = XMLFunctions.ConvertToColor(node.GetAttribute("hilitecolor"))
+        If node.HasAttribute("font") Then pFont = StringToFont(node.GetAttribute("font"))
+        pUseImages = XMLFunctions.GetBoolAttrib(node, "useimages")
+    End Sub
+
+    Public Function XML() As String
+        Dim ret As String = "<InputPanel " & XMLAttribs() _
+                             & " hilitecolor='" & XMLFunctions.ColorToString(pHiLiteColor) & "'" _
+                             & " font='" & FontToString(pFont) & "'"
+        If pUseImages Then ret &= " useimages='True'"
+        Return ret & "/>"
+    End Function
+End Class
+''' <summary>
+''' A message area. It is written as a Message element, which SkinCanvas renames for the pause
+''' and congratulation messages.
+''' </summary>
+Public Class SkinMessage
+    Inherits SkinComponent
+    Public Sub New(ByVal skin As SudokuSkin, ByVal node As XmlElement)
+        MyBase.New(skin, node)
+    End Sub
+    Public Function XML() As String
+        Return "<Message " & XMLAttribs() & "/>"
+    End Function
+End Class
+Public Class SkinTimer
+    Inherits SkinComponent
+    Public Sub New(ByVal skin As SudokuSkin, ByVal node As XmlElement)
+        MyBase.New(skin, node)
+    End Sub
+    Public Function XML() As String
+        Return "<Timer " & XMLAttribs() & "/>"
     End Function
 End Class

@@ -156,7 +156,7 @@ Public Class frmConnection
     Private Sub btnHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHelp.Click
         Dim p As New Process
         Dim p0 As String = System.IO.Path.GetDirectoryName( _
-                           System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+                           System.Reflection.Assembly.GetExecutingAssembly.Location)
         ' The "#human" fragment opens the help page at that anchor.
         Process.CreateProc("Iexplore.exe", p0 & "\SudokuSniperHelp.htm#human", Nothing)
     End Sub

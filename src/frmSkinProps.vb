@@ -27,7 +27,7 @@ Partial Public Class frmSkinProps
 
     Private Sub frmSkinProps_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         appPath = System.IO.Path.GetDirectoryName( _
-          System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
+          System.Reflection.Assembly.GetExecutingAssembly().Location)
 
         Skin = New SudokuSkin()
         Skin.AppPath = appPath

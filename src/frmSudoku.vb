@@ -164,7 +164,7 @@ Public Class frmSudoku
         tbPen.Pushed = True
 
         'set paths
-        appPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
+        appPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
 
         'initialize file paths
         autoPuzzleFile = appPath + "\current.sud"

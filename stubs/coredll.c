@@ -1,0 +1,80 @@
+/*
+ * STAND-IN for the Pocket PC's coredll.dll serial-port calls (CreateFile, ReadFile, WriteFile,
+ * CloseHandle) that BluetoothComms uses for its Bluetooth serial ports: a device, not to be had
+ * here. A port "COMn:" is a named pipe "COMn" in the current folder, made when missing, so two
+ * copies of the program started in one folder, one with In 8 / Out 7 and the other with
+ * In 7 / Out 8, reach each other. Each WriteFile sends one message with its length in front,
+ * and ReadFile returns one such message, or success with no bytes after a short wait when
+ * nothing came, as a serial port's read timeout does. Mono loads it as libcoredll.so.
+ */
+#include <fcntl.h>
+#include <poll.h>
+#include <string.h>
+#include <sys/stat.h>
+#include <unistd.h>
+
+#define READ_WAIT_MS 200
+
+int CreateFile(const char *name, int access, int share, int security, int disposition,
+               int flags, int template_file)
+{
+    char path[64];
+    size_t len = strlen(name);
+    if (len == 0 || len >= sizeof path) return -1;
+    strcpy(path, name);
+    if (path[len - 1] == ':') path[len - 1] = '\0';
+    mkfifo(path, 0666);
+    /* Opened for reading and writing, a named pipe opens at once whether or not a peer is there. */
+    return open(path, O_RDWR);
+}
+
+static int read_all(int fd, unsigned char *buf, int count)
+{
+    int done = 0;
+    while (done < count) {
+        int n = (int)read(fd, buf + done, count - done);
+        if (n <= 0) return 0;
+        done += n;
+    }
+    return 1;
+}
+
+int ReadFile(int handle, unsigned char *buffer, int size, int *bytes_read, int *overlapped)
+{
+    struct pollfd p = { handle, POLLIN, 0 };
+    unsigned char head[2], skip;
+    int length, i;
+    *bytes_read = 0;
+    if (fcntl(handle, F_GETFD) < 0) return 0;
+    if (poll(&p, 1, READ_WAIT_MS) <= 0) return 1;
+    if (!read_all(handle, head, 2)) return 0;
+    length = head[0] << 8 | head[1];
+    for (i = 0; i < length; i++) {
+        if (i < size) {
+            if (!read_all(handle, buffer + i, 1)) return 0;
+        } else if (!read_all(handle, &skip, 1)) {
+            return 0;
+        }
+    }
+    *bytes_read = length < size ? length : size;
+    return 1;
+}
+
+int WriteFile(int handle, const unsigned char *buffer, int count, int *bytes_written, int overlapped)
+{
+    unsigned char message[2 + 512];
+    *bytes_written = 0;
+    if (count < 0 || count > 512) return 0;
+    message[0] = (unsigned char)(count >> 8);
+    message[1] = (unsigned char)count;
+    memcpy(message + 2, buffer, count);
+    /* One write under the pipe's atomic size keeps a message whole. */
+    if (write(handle, message, count + 2) != count + 2) return 0;
+    *bytes_written = count;
+    return 1;
+}
+
+int CloseHandle(int handle)
+{
+    return close(handle) == 0;
+}
