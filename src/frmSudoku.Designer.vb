@@ -208,6 +208,7 @@ Partial Class frmSudoku
         Me.BackColor = System.Drawing.Color.AliceBlue
         Me.ClientSize = New System.Drawing.Size(240, 296)
         Me.ToolBar.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.KeyPreview = True
         Me.Controls.Add(Me.labGridMess)
         Me.Controls.Add(Me.panBottom)
         Me.Controls.Add(Me.picGrid)
