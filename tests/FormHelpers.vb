@@ -82,3 +82,60 @@ Public Module FormHelpers
     End Sub
 
 End Module
+
+Public Module GameHelpers
+
+    ''' <summary>
+    ''' Menu > New Game... answered with the bot and level, as a user picks them in Sniper Options.
+    ''' </summary>
+    Public Function StartBotGame(ByVal frm As frmSudoku, ByVal bot As String, ByVal level As Integer) As List(Of String)
+        Return Answering(Sub() CallPrivate(frm, "mnuNewGame_Click", frm, EventArgs.Empty),
+                         Sub(f As Form)
+                             If TypeOf f Is frmSniperOpts Then
+                                 Dim opts As frmSniperOpts = CType(f, frmSniperOpts)
+                                 opts.lstOpponents.SelectedItem = bot
+                                 opts.lstPuzzleLevel.SelectedIndex = level
+                                 opts.btnStart.PerformClick()
+                             Else
+                                 ClickButton(f, "OK")
+                             End If
+                         End Sub)
+    End Function
+
+    Public Function Board(ByVal frm As frmSudoku) As Sudoku
+        Return CType(GetField(frm, "Sud"), Sudoku)
+    End Function
+
+    ''' <summary>
+    ''' The first empty cell, in reading order, that is not in the excluded row.
+    ''' </summary>
+    Public Function EmptyCell(ByVal sud As Sudoku, Optional ByVal notRow As Integer = 0) As SudCell
+        For row As Short = 1 To 9
+            For col As Short = 1 To 9
+                If sud(row, col).Value = 0 AndAlso row <> notRow Then Return sud(row, col)
+            Next
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' A tap on the grid at the middle of the cell.
+    ''' </summary>
+    Public Sub TapCell(ByVal frm As frmSudoku, ByVal cell As SudCell)
+        CallPrivate(frm, "picGrid_MouseUp", frm, New MouseEventArgs(MouseButtons.Left, 1, (cell.Col - 1) * 26 + 13, (cell.Row - 1) * 26 + 13, 0))
+    End Sub
+
+    Public Sub PressKey(ByVal frm As frmSudoku, ByVal key As Keys)
+        CallPrivate(frm, "frmSudoku_KeyUp", frm, New KeyEventArgs(key))
+    End Sub
+
+    Public Sub ClickTool(ByVal frm As frmSudoku, ByVal button As ToolBarButton)
+        If button.Style = ToolBarButtonStyle.ToggleButton Then button.Pushed = Not button.Pushed
+        CallPrivate(frm, "ToolBar_ButtonClick", frm, New ToolBarButtonClickEventArgs(button))
+    End Sub
+
+    Public Function Score(ByVal frm As frmSudoku, ByVal name As String) As Integer
+        Return CInt(GetField(frm, name))
+    End Function
+
+End Module
