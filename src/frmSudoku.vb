@@ -415,7 +415,7 @@ Public Class frmSudoku
             Dim tx, ty As Int16
             For i = 0 To sKey.Length - 1
                 v = CShort(sKey.Substring(i, 1)) - 1
-                tx = x + v Mod 3 * smalloff + TEXT_OFFSET
+                tx = x + (v Mod 3) * smalloff + TEXT_OFFSET
                 ' Marks sit on 8-pixel rows by digit: 1-3 on the top row, 4-6 in the middle, 7-9
                 ' at the bottom.
                 ty = y + Int(v / 3) * smalloff - 1

@@ -96,9 +96,29 @@ Public Class GameTests
         Dim marked As SudCell = CType(GetField(frm, "currCell"), SudCell)
         Assert.Equal("35", marked.Possible)
         Assert.Equal(0S, marked.Value)
+        ' Candidate marks sit three to a row: 3 at the top right of the cell, 5 in the middle.
+        Dim x As Integer = (marked.Col - 1) * 26 + ((marked.Col - 1) \ 3) * 2 + 1
+        Dim y As Integer = (marked.Row - 1) * 26 + ((marked.Row - 1) \ 3) * 2 + 1
+        Assert.True(Inked(frm, x + 18, y + 1, 6, 7))
+        Assert.True(Inked(frm, x + 10, y + 8, 7, 8))
+        Assert.False(Inked(frm, x + 2, y + 1, 7, 6))
         PressKey(frm, Keys.Delete)
         Assert.Equal("", marked.Possible)
     End Sub
+
+    ''' <summary>
+    ''' Whether the board shows anything but the cell background in the rectangle.
+    ''' </summary>
+    Private Shared Function Inked(ByVal frm As frmSudoku, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer) As Boolean
+        Dim image As Bitmap = CType(frm.picGrid.Image, Bitmap)
+        Dim back As Integer = CType(GetField(frm, "skinCell"), SkinCell).BackColor.ToArgb
+        For px As Integer = x To x + w - 1
+            For py As Integer = y To y + h - 1
+                If image.GetPixel(px, py).ToArgb <> back Then Return True
+            Next
+        Next
+        Return False
+    End Function
 
     <Fact>
     Public Sub Bonus_CompletingARowOfOwnCellsScoresThree()
@@ -179,7 +199,7 @@ Public Class GameTests
     End Sub
 
     <Fact>
-    Public Sub Pause_FromTheToolbar_StopsTheBotAndATapResumes()
+    Public Sub Pause_FromTheToolbarOrLosingFocus_StopsTheBot_AndATapOrFocusResumes()
         StartBotGame(frm, "BabyBot", 0)
         ClickTool(frm, frm.tbInfo)
         Assert.True(CBool(GetField(frm, "paused")))
@@ -189,6 +209,13 @@ Public Class GameTests
         Assert.False(CBool(GetField(frm, "paused")))
         Assert.True(frm.BotTimer.Enabled)
         Assert.True(frm.mnuMain.Enabled)
+
+        ' Losing focus pauses too, and getting it back resumes.
+        CallPrivate(frm, "frmSudoku_Deactivate", frm, EventArgs.Empty)
+        Assert.True(CBool(GetField(frm, "paused")))
+        CallPrivate(frm, "frmSudoku_Activated", frm, EventArgs.Empty)
+        Assert.False(CBool(GetField(frm, "paused")))
+        Assert.True(frm.BotTimer.Enabled)
     End Sub
 
     <Fact>
