@@ -14,6 +14,17 @@
 #include <unistd.h>
 
 #define READ_WAIT_MS 200
+#define MAX_HANDLES 4096
+
+/* Handles are numbered from 1 and never given out twice, so a read still pending on a closed
+ * handle fails instead of reading a port opened later under the same file descriptor. */
+static int handle_fds[MAX_HANDLES];
+static int handle_count;
+
+static int fd_of(int handle)
+{
+    return handle >= 1 && handle <= handle_count ? handle_fds[handle - 1] : -1;
+}
 
 int CreateFile(const char *name, int access, int share, int security, int disposition,
                int flags, int template_file)
@@ -25,7 +36,10 @@ int CreateFile(const char *name, int access, int share, int security, int dispos
     if (path[len - 1] == ':') path[len - 1] = '\0';
     mkfifo(path, 0666);
     /* Opened for reading and writing, a named pipe opens at once whether or not a peer is there. */
-    return open(path, O_RDWR);
+    int fd = open(path, O_RDWR);
+    if (fd < 0 || handle_count == MAX_HANDLES) return -1;
+    handle_fds[handle_count] = fd;
+    return ++handle_count;
 }
 
 static int read_all(int fd, unsigned char *buf, int count)
@@ -41,18 +55,19 @@ static int read_all(int fd, unsigned char *buf, int count)
 
 int ReadFile(int handle, unsigned char *buffer, int size, int *bytes_read, int *overlapped)
 {
-    struct pollfd p = { handle, POLLIN, 0 };
+    int fd = fd_of(handle);
+    struct pollfd p = { fd, POLLIN, 0 };
     unsigned char head[2], skip;
     int length, i;
     *bytes_read = 0;
-    if (fcntl(handle, F_GETFD) < 0) return 0;
-    if (poll(&p, 1, READ_WAIT_MS) <= 0) return 1;
-    if (!read_all(handle, head, 2)) return 0;
+    if (fd < 0) return 0;
+    if (poll(&p, 1, READ_WAIT_MS) <= 0) return fd_of(handle) == fd;
+    if (fd_of(handle) != fd || !read_all(fd, head, 2)) return 0;
     length = head[0] << 8 | head[1];
     for (i = 0; i < length; i++) {
         if (i < size) {
-            if (!read_all(handle, buffer + i, 1)) return 0;
-        } else if (!read_all(handle, &skip, 1)) {
+            if (!read_all(fd, buffer + i, 1)) return 0;
+        } else if (!read_all(fd, &skip, 1)) {
             return 0;
         }
     }
@@ -69,12 +84,15 @@ int WriteFile(int handle, const unsigned char *buffer, int count, int *bytes_wri
     message[1] = (unsigned char)count;
     memcpy(message + 2, buffer, count);
     /* One write under the pipe's atomic size keeps a message whole. */
-    if (write(handle, message, count + 2) != count + 2) return 0;
+    if (write(fd_of(handle), message, count + 2) != count + 2) return 0;
     *bytes_written = count;
     return 1;
 }
 
 int CloseHandle(int handle)
 {
-    return close(handle) == 0;
+    int fd = fd_of(handle);
+    if (fd < 0) return 0;
+    handle_fds[handle - 1] = -1;
+    return close(fd) == 0;
 }

@@ -2,25 +2,21 @@
 ''' The link runs over the serial-port stand-in: ports are named pipes in the current folder.
 ''' </summary>
 Public Class BluetoothTests
-    Implements IDisposable
+    Inherits MainWindowTest
 
     Private ReadOnly oldFolder As String = Environment.CurrentDirectory
     Private ReadOnly peer As New BluetoothComms()
-    Private frm As frmSudoku
 
     Public Sub New()
-        ResetAppFolder()
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
         IO.Directory.CreateDirectory(folder)
         Environment.CurrentDirectory = folder
-        frm = StartMainForm()
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         FormLink().Disconnect()
         peer.Disconnect()
-        frm.BotTimer.Enabled = False
-        frm.Dispose()
+        MyBase.Dispose()
         Environment.CurrentDirectory = oldFolder
     End Sub
 
@@ -33,7 +29,7 @@ Public Class BluetoothTests
     ''' link drops the first thing it reads.
     ''' </summary>
     Private Sub ConnectPeer()
-        Threading.Thread.Sleep(500)
+        Threading.Thread.Sleep(1000)
         peer.Connect(7, 8)
     End Sub
 
@@ -67,7 +63,7 @@ Public Class BluetoothTests
     <Fact>
     Public Sub ConnectDialog_WaitsThenConnects_AndThePortsAreRemembered()
         peer.Connect(7, 8)
-        Threading.Thread.Sleep(500)
+        Threading.Thread.Sleep(1000)
         Dim statuses As New List(Of String)
         Answering(Sub() CallPrivate(frm, "mnuConnect_Click", frm, EventArgs.Empty),
                   Sub(f As Form)

@@ -83,6 +83,27 @@ Public Module FormHelpers
 
 End Module
 
+''' <summary>
+''' Each test starts the main window in a clean program folder and closes it at the end.
+''' </summary>
+Public MustInherit Class MainWindowTest
+    Implements IDisposable
+
+    Protected frm As frmSudoku
+
+    Public Sub New()
+        ResetAppFolder()
+        frm = StartMainForm()
+    End Sub
+
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        frm.BotTimer.Enabled = False
+        frm.Dispose()
+        ResetAppFolder()
+    End Sub
+
+End Class
+
 Public Module GameHelpers
 
     ''' <summary>

@@ -1,17 +1,5 @@
 Public Class GameTests
-    Implements IDisposable
-
-    Private frm As frmSudoku
-
-    Public Sub New()
-        ResetAppFolder()
-        frm = StartMainForm()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        frm.BotTimer.Enabled = False
-        frm.Dispose()
-    End Sub
+    Inherits MainWindowTest
 
     <Fact>
     Public Sub NewGame_StartsTheNextTrialPuzzleOfTheLevelAgainstTheChosenBot()

@@ -1,17 +1,5 @@
 Public Class SaveLoadTests
-    Implements IDisposable
-
-    Private frm As frmSudoku
-
-    Public Sub New()
-        ResetAppFolder()
-        frm = StartMainForm()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        frm.BotTimer.Enabled = False
-        frm.Dispose()
-    End Sub
+    Inherits MainWindowTest
 
     ''' <summary>
     ''' A game with one right entry of each side, and the opponent's colour changed.

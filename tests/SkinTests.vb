@@ -1,18 +1,5 @@
 Public Class SkinTests
-    Implements IDisposable
-
-    Private frm As frmSudoku
-
-    Public Sub New()
-        ResetAppFolder()
-        frm = StartMainForm()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        frm.BotTimer.Enabled = False
-        frm.Dispose()
-        ResetAppFolder()
-    End Sub
+    Inherits MainWindowTest
 
     ''' <summary>
     ''' Picks a colour for box as a user does: the box takes focus, then a click on the swatch.
