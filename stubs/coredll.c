@@ -58,20 +58,18 @@ int ReadFile(int handle, unsigned char *buffer, int size, int *bytes_read, int *
     int fd = fd_of(handle);
     struct pollfd p = { fd, POLLIN, 0 };
     unsigned char head[2], skip;
-    int length, i;
+    int length, kept, i;
     *bytes_read = 0;
     if (fd < 0) return 0;
     if (poll(&p, 1, READ_WAIT_MS) <= 0) return fd_of(handle) == fd;
     if (fd_of(handle) != fd || !read_all(fd, head, 2)) return 0;
     length = head[0] << 8 | head[1];
-    for (i = 0; i < length; i++) {
-        if (i < size) {
-            if (!read_all(fd, buffer + i, 1)) return 0;
-        } else if (!read_all(fd, &skip, 1)) {
-            return 0;
-        }
-    }
-    *bytes_read = length < size ? length : size;
+    kept = length < size ? length : size;
+    if (!read_all(fd, buffer, kept)) return 0;
+    /* What does not fit the buffer is dropped, so the next read starts at the next message. */
+    for (i = kept; i < length; i++)
+        if (!read_all(fd, &skip, 1)) return 0;
+    *bytes_read = kept;
     return 1;
 }
 
