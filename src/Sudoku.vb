@@ -726,7 +726,7 @@ Public Class Sudoku
   End Sub
   ''' <summary>
   ''' Attributes are built with single quotes and all of them are turned into double quotes at the
-  ''' end, so an apostrophe inside a player name or the comment becomes a double quote too.
+  ''' end; player names and the comment are escaped first, so they keep their apostrophes.
   ''' </summary>
   Public Function XML(Optional ByVal comment As String = "") As String
     Dim cell As SudCell
@@ -758,14 +758,14 @@ Public Class Sudoku
     If pElapsedSeconds > 0 Then
       sb.Append(vbCrLf & "<elapsed>" & pElapsedSeconds.ToString & "</elapsed>")
     End If
-    If comment.Length Then sb.Append(vbCrLf & "<comment>" & comment & "</comment>")
+    If comment.Length Then sb.Append(vbCrLf & "<comment>" & System.Security.SecurityElement.Escape(comment) & "</comment>")
     sb.Append(vbCrLf & "</Info>")
 
     ' Write the scores
     If pSniper Then
       sb.Append(vbCrLf & "<Sniper>")
       For col = 0 To 1
-        sb.Append(vbCrLf & "<player name='" & Player(col).Name & "' color='" & Player(col).Color.ToArgb.ToString & "' score='" & Player(col).Score.ToString & "'/>")
+        sb.Append(vbCrLf & "<player name='" & System.Security.SecurityElement.Escape(Player(col).Name) & "' color='" & Player(col).Color.ToArgb.ToString & "' score='" & Player(col).Score.ToString & "'/>")
       Next
       sb.Append(vbCrLf & "</Sniper>")
     End If
@@ -991,8 +991,8 @@ Public Class Sudoku
 
     If numFixed <= target Then Return True
 
-    ' In symmetric mode only rows and columns 1 to 5 are visited, and each removal takes the
-    ' mirror cell (10 - row, 10 - col) with it.
+    ' In symmetric mode only rows 1 to 5 are visited, and each removal takes the mirror cell
+    ' (10 - row, 10 - col) with it.
     If symmetric Then
       maxValue = 5S
     Else
@@ -1000,7 +1000,7 @@ Public Class Sudoku
     End If
 
     For row = 1S To maxValue
-      For col = 1S To maxValue
+      For col = 1S To 9S
         If pPuzzle(row, col).Fixed Then
 
           ' Unfix the cell (say this is a mistake), then clear out everything and try to derive the values without it

@@ -24,6 +24,22 @@ Public Class EngineTests
         Assert.True(sud.SolveKnown())
         Assert.True(sud.CheckValues())
         Assert.True(sud.CheckSolution())
+
+        ' An Advanced puzzle keeps no mirrored pair of givens that it could do without.
+        sud = NewPuzzle(19037112)
+        For row As Short = 1 To 5
+            For col As Short = 1 To 9
+                Dim cell As SudCell = sud(row, col)
+                Dim pair As SudCell = sud(10 - row, 10 - col)
+                If cell.Fixed Then
+                    cell.Fixed = False : pair.Fixed = False
+                    sud.ClearDerivedCells()
+                    Assert.False(sud.SolveKnown(), row & "," & col)
+                    cell.Fixed = True : pair.Fixed = True
+                    cell.Value = cell.Ans : pair.Value = pair.Ans
+                End If
+            Next
+        Next
     End Sub
 
     <Fact>
@@ -137,7 +153,7 @@ Public Class EngineTests
         sud(1, 1).Possible = "37"
         sud.ElapsedSeconds = 321
         sud.Sniper = True
-        sud.Player(0).Name = "Me"
+        sud.Player(0).Name = "Jo's <Bot> & Co"
         sud.Player(0).Color = Color.FromArgb(1, 2, 3)
         sud.Player(0).Score = 5
         sud.Player(1).Name = "BestBot"
@@ -155,9 +171,11 @@ Public Class EngineTests
             Assert.Equal(1969702L, copy.PuzzleNumber)
             Assert.Equal(321L, copy.ElapsedSeconds)
             Assert.Equal("BestBot", copy.Player(1).Name)
+            Assert.Equal("Jo's <Bot> & Co", copy.Player(0).Name)
             Assert.Equal(Color.FromArgb(1, 2, 3).ToArgb, copy.Player(0).Color.ToArgb)
         Next
         IO.File.Delete(file)
+        Assert.True(New Sudoku().Load(sud.XML("It's <new> & fun")))
     End Sub
 
     <Fact>
