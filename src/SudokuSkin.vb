@@ -126,17 +126,15 @@ Public Class SudokuSkin
 
         canvasNode = XMLFunctions.SelectSingleNode(root, "Canvases")
         Try
-            ' Only the first child of Canvases is carried over. It is replaced by pCanvas.XML when
-            ' its name attribute matches CanvasName and kept as is otherwise; any further children
-            ' are not written back.
-            Dim cnode As XmlElement = canvasNode.FirstChild
-            If cnode.Name = "Canvas" Then
-                If cnode.GetAttribute("name") = pCanvasName Then
+            ' Every child of Canvases is carried over: the Canvas whose name attribute matches
+            ' CanvasName is replaced by pCanvas.XML, and the others are kept as they are.
+            For Each cnode As XmlNode In canvasNode.ChildNodes
+                If cnode.Name = "Canvas" AndAlso CType(cnode, XmlElement).GetAttribute("name") = pCanvasName Then
                     innerText &= pCanvas.XML
                 Else
                     innerText &= cnode.OuterXml
                 End If
-            End If
+            Next
             canvasNode.InnerXml = innerText
             ' Reparsing the document replaces its element tree, so root must be fetched again or
             ' it would point into the discarded tree.
@@ -156,9 +154,11 @@ Public Class SudokuSkin
         pCanvasBitmap = LoadImageFromNode(simgnode)
         If pCanvasBitmap Is Nothing Then pCanvasBitmap = LoadImageFromFile(pCanvasFile)
 
+        ' TransImage is optional, so an earlier skin's values are cleared first.
+        pTransFile = ""
+        pTransBitmap = Nothing
+        pTransColor = Color.Empty
         simgnode = XMLFunctions.SelectSingleNode(root, "TransImage")
-        ' TransImage is optional. TransColor keeps its previous value when the transcolor
-        ' attribute is absent.
         If simgnode Is Nothing Then Exit Sub
         pTransFile = XMLFunctions.GetAttrib(simgnode, "src")
         pTransBitmap = LoadImageFromNode(simgnode)
@@ -195,11 +195,11 @@ Public Class SudokuSkin
             Return False
         End If
 
-        ' The first Canvas element is used whatever name is passed. The name is only recorded, for
+        ' The first Canvas element is used whatever name is passed. Its own name is recorded, for
         ' UpdateSkinDocFromCanvas to match against.
         Dim imgnode As XmlElement = XMLFunctions.SelectSingleNode(root, "Canvases/Canvas")
         pCanvas = New SkinCanvas(Me, imgnode)
-        pCanvasName = name
+        pCanvasName = XMLFunctions.GetAttrib(imgnode, "name")
         Return True
     End Function
     Friend Function GetNode(ByVal path As String) As XmlElement
@@ -227,17 +227,19 @@ Public Class SudokuSkin
         If makeTransparent Then
             Dim ia As New ImageAttributes
             Dim mcolor As Color
-            mcolor = gbm.GetPixel(1, 1)
+            mcolor = srcBitmap.GetPixel(srcRect.X + 1, srcRect.Y + 1)
             ia.SetColorKey(mcolor, mcolor)
             gr.DrawImage(srcBitmap, rs, srcRect.X, srcRect.Y, srcRect.Width, srcRect.Height, GraphicsUnit.Pixel, ia)
+            ia.Dispose()
         Else
             gr.DrawImage(srcBitmap, rs, srcRect, GraphicsUnit.Pixel)
         End If
+        gr.Dispose()
         Return gbm
     End Function
 
     Friend Function XML() As String
-        Dim ret As String = "<SudokuSkin><SourceImage src='" & pCanvasFile & "'/>"
+        Dim ret As String = "<SudokuSkin><CanvasImage src='" & pCanvasFile & "'/>"
         ret &= "<Canvases>" & pCanvas.XML & "</Canvases>"
         ret &= "</SudokuSkin>"
         ' Attributes are built with single quotes and every ' then becomes ", so values written
@@ -528,7 +530,8 @@ Public Class SkinGrid
         Dim ret As String = "<Grid " & XMLAttribs() _
                              & " thincolor='" & XMLFunctions.ColorToString(pThinLineColor) & "'" _
                              & " thickcolor='" & XMLFunctions.ColorToString(pThickLineColor) & "'>"
-        ret &= pCells.XML & "</Grid>"
+        If Not pCells Is Nothing Then ret &= pCells.XML
+        ret &= "</Grid>"
         Return ret
     End Function
 End Class

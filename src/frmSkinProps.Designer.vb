@@ -5,6 +5,7 @@ Partial Public Class frmSkinProps
 
     'Form overrides dispose to clean up the component list.
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso bmSwatch IsNot Nothing Then bmSwatch.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 

@@ -970,6 +970,7 @@ Public Class frmSudoku
             Skin.Name = ""
             ApplySkin("Classic")
         End If
+        frm.Dispose()
 
     End Sub
 

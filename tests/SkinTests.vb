@@ -73,6 +73,16 @@ Public Class SkinTests
         Assert.True(copy.Canvas.InputPanel.DrawBorder)
         Assert.Equal(12.0F, copy.Canvas.Grid.Cells.TxtFont.Size)
         IO.File.Delete(IO.Path.Combine(AppFolder, "RoundTrip.skn"))
+
+        ' A transparent copy keys out the colour at the corner of the source region.
+        Dim source As New Bitmap(4, 4)
+        For Each point As Point In New Point() {New Point(0, 0), New Point(1, 1), New Point(2, 2)}
+            source.SetPixel(point.X, point.Y, Color.Red)
+        Next
+        source.SetPixel(3, 3, Color.Blue)
+        Dim image As Bitmap = skin.GetBitmap(New Rectangle(0, 0, 4, 4), source, , , True)
+        Assert.Equal(0, image.GetPixel(0, 0).A)
+        Assert.Equal(Color.Blue.ToArgb, image.GetPixel(3, 3).ToArgb)
     End Sub
 
 End Class
