@@ -45,7 +45,7 @@ Public Class BluetoothComms
     ByVal Buffer() As Byte, _
      ByVal nNumberOfBytesToRead As Integer, _
      ByRef lpNumberOfBytesRead As Integer, _
-     ByRef lpOverlapped As Integer) As Integer
+     ByVal lpOverlapped As Integer) As Integer
 
     'This API is used to write an outgoing message.
     Private Declare Function WriteFile Lib "coredll.dll" ( _
@@ -84,7 +84,8 @@ Public Class BluetoothComms
     Private stopThread As Boolean = False
     Dim pMessage As String
     ''' <summary>
-    ''' Filled from the receive thread. A Microsoft.VisualBasic Collection indexes from 1.
+    ''' Filled from the receive thread, under SyncLock on the collection. A Microsoft.VisualBasic
+    ''' Collection indexes from 1.
     ''' </summary>
     Dim pMessages As New Collection
     ''' <summary>
@@ -196,13 +197,14 @@ Public Class BluetoothComms
         ' The flag is reset before the new thread starts; a True left over from an earlier
         ' Disconnect would otherwise end the new loop on its first check.
         stopThread = False
+        ' Waiting lasts until ReceiveLoop reads ARE_YOU_THERE or ACKNOWLEDGE; it is set before the
+        ' loop starts, so a reply read at once is not overwritten.
+        pStatus = ConnectStatus.Waiting
         ' A Thread is a foreground thread unless IsBackground is set, so a running loop keeps the
         ' process alive.
         threadReceive = New Thread(AddressOf ReceiveLoop)
         threadReceive.Start()
         Send(ARE_YOU_THERE)
-        ' Waiting lasts until ReceiveLoop reads ARE_YOU_THERE or ACKNOWLEDGE.
-        pStatus = ConnectStatus.Waiting
         RaiseEvent StatusChanged()
     End Sub
 
@@ -268,10 +270,11 @@ Public Class BluetoothComms
         Dim bytesReceived(300) As Byte
         Dim returnValue As Integer
 
+        ' The opening read asks for no bytes, so a message the peer sent first is left for the loop.
         returnValue = _
         ReadFile(CInt(infileHandler), _
         bytesReceived, _
-        bytesReceived.Length, _
+        0, _
         numReadWrite, 0)
         Application.DoEvents()
 
@@ -293,7 +296,12 @@ Public Class BluetoothComms
 
             ' Check the return value to assure that we're still connected.
             If returnValue = 0 Then
-                ' Bail if connection is broken.
+                ' Bail if connection is broken. A link that dropped by itself closes its handles
+                ' here, since Disconnect does nothing once the status is Disconnected.
+                If Not stopThread Then
+                    CloseHandle(CInt(infileHandler))
+                    CloseHandle(CInt(outfileHandler))
+                End If
                 pStatus = ConnectStatus.Disconnected
                 ' When raised from here, StatusChanged runs on the receive thread. Windows Forms
                 ' handlers must marshal to the UI thread before touching controls.
@@ -353,7 +361,9 @@ Public Class BluetoothComms
                     ' and should be saved for later perusal.
                     ' Ideally, the app will handle the newly added message in
                     ' response to a RemoteDisconnect or a StatusChanged event.
-                    pMessages.Add(pMessage)
+                    SyncLock pMessages
+                        pMessages.Add(pMessage)
+                    End SyncLock
             End Select
 
             ' Once we've completely processed the previous transmission,

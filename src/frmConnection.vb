@@ -141,7 +141,8 @@ Public Class frmConnection
     Private Sub btnOK_Click(ByVal sender As System.Object, _
                             ByVal e As System.EventArgs) _
                             Handles btnOK.Click
-        ' Closing the form leaves the BT link in whatever state it is in.
+        ' Closing the form leaves the BT link in whatever state it is in; its status timer stops.
+        Timer.Enabled = False
         Me.Close()
     End Sub
 

@@ -2081,8 +2081,10 @@ Public Class frmSudoku
         Dim sCell As SudCell
 
         While BT.Messages.Count
-            cellText = CStr(BT.Messages(1))
-            BT.Messages.Remove(1)
+            SyncLock BT.Messages
+                cellText = CStr(BT.Messages(1))
+                BT.Messages.Remove(1)
+            End SyncLock
 
             If cellText.Length > 0 AndAlso Char.IsDigit(cellText(0)) Then
                 action = CShort(cellText.Substring(0, 1))
@@ -2098,7 +2100,8 @@ Public Class frmSudoku
                         ' Row, column and value must each be 1-9, so an erase is never applied
                         ' from a message.
                         sCell = Sud.Grid(CShort(cellText.Substring(2, 1)), CShort(cellText.Substring(3, 1)))
-                        If Not sCell Is Nothing Then
+                        ' A cell that already holds its answer stays as it is.
+                        If Not sCell Is Nothing AndAlso sCell.Value <> sCell.Ans Then
                             sCell.Value = CShort(cellText.Substring(4, 1))
                             OpponentFilledCell(sCell)
 
@@ -2183,7 +2186,7 @@ Public Class frmSudoku
 
     ''' <summary>
     ''' While connected, the timer polls at HUMAN_INTERVAL and the File menu is disabled. Otherwise
-    ''' polling stops and File is enabled again.
+    ''' a human game's polling stops, a bot game goes on, and File is enabled again.
     ''' </summary>
     Private Sub SetConnectedState()
 
@@ -2194,7 +2197,7 @@ Public Class frmSudoku
                 tbComms.ImageIndex = 7
                 mnuFile.Enabled = False
             Case Else
-                BotTimer.Enabled = False
+                If SudBot.Human Then BotTimer.Enabled = False
                 tbComms.ImageIndex = 6
                 mnuFile.Enabled = True
         End Select

@@ -5,7 +5,7 @@
  * copies of the program started in one folder, one with In 8 / Out 7 and the other with
  * In 7 / Out 8, reach each other. Each WriteFile sends one message with its length in front,
  * and ReadFile returns one such message, or success with no bytes after a short wait when
- * nothing came, as a serial port's read timeout does. Mono loads it as libcoredll.so.
+ * nothing came, as a serial port's read timeout does; a read of no bytes takes nothing. Mono loads it as libcoredll.so.
  */
 #include <fcntl.h>
 #include <poll.h>
@@ -61,6 +61,7 @@ int ReadFile(int handle, unsigned char *buffer, int size, int *bytes_read, int *
     int length, kept, i;
     *bytes_read = 0;
     if (fd < 0) return 0;
+    if (size == 0) return 1;
     if (poll(&p, 1, READ_WAIT_MS) <= 0) return fd_of(handle) == fd;
     if (fd_of(handle) != fd || !read_all(fd, head, 2)) return 0;
     length = head[0] << 8 | head[1];

@@ -25,8 +25,7 @@ Public Class BluetoothTests
     End Function
 
     ''' <summary>
-    ''' Connects the peer as a second user does, once the first side's opening read is over: the
-    ''' link drops the first thing it reads.
+    ''' Connects the peer as a second user does, a little after the first side.
     ''' </summary>
     Private Sub ConnectPeer()
         Threading.Thread.Sleep(1000)
@@ -49,7 +48,8 @@ Public Class BluetoothTests
         AddHandler peer.RemoteDisconnect, Sub() dropped = True
         other.Connect(8, 7)
         Assert.Equal(BluetoothComms.ConnectStatus.Waiting, other.Status)
-        ConnectPeer()
+        ' Both sides connecting at once still see each other's first message.
+        peer.Connect(7, 8)
         WaitFor(Function() other.Status = BluetoothComms.ConnectStatus.Connected AndAlso peer.Status = BluetoothComms.ConnectStatus.Connected)
         other.Send("4|123")
         WaitFor(Function() peer.Messages.Count = 1)
@@ -62,14 +62,13 @@ Public Class BluetoothTests
 
     <Fact>
     Public Sub ConnectDialog_WaitsThenConnects_AndThePortsAreRemembered()
-        peer.Connect(7, 8)
-        Threading.Thread.Sleep(1000)
         Dim statuses As New List(Of String)
         Answering(Sub() CallPrivate(frm, "mnuConnect_Click", frm, EventArgs.Empty),
                   Sub(f As Form)
                       Dim dialog As frmConnection = CType(f, frmConnection)
                       dialog.btnConnect.PerformClick()
                       statuses.Add(dialog.labStatus.Text)
+                      ConnectPeer()
                       WaitFor(Function() dialog.labStatus.Text = "Connected")
                       statuses.Add(dialog.labStatus.Text)
                       dialog.btnOK.PerformClick()
@@ -116,6 +115,14 @@ Public Class BluetoothTests
         CallPrivate(frm, "CheckForMessages")
         Assert.Equal(cell.Ans, cell.Value)
         Assert.Equal(1S, cell.Player)
+        Assert.Equal(1, Score(frm, "oppScore"))
+
+        ' An entry for a cell already answered here leaves it ours.
+        Dim mine As SudCell = EmptyCell(Board(frm))
+        mine.Value = mine.Ans
+        inbox.Add("4|" & mine.Row & mine.Col & mine.Ans)
+        CallPrivate(frm, "CheckForMessages")
+        Assert.Equal(0S, mine.Player)
         Assert.Equal(1, Score(frm, "oppScore"))
 
         inbox.Add("5|7")
