@@ -50,7 +50,9 @@ Partial Public Class frmSniperOpts
         x = 0
         y = 0
         For i = 0 To paletter.GetUpperBound(0)
-            g.FillRectangle(New SolidBrush(paletter(i)), x, y, 20, 20)
+            Dim brush As New SolidBrush(paletter(i))
+            g.FillRectangle(brush, x, y, 20, 20)
+            brush.Dispose()
             x += 20
             ' With 20-pixel squares and a 100x80 bitmap, each row holds 5 swatches, so the 20
             ' colours fill exactly 4 rows.
@@ -59,6 +61,7 @@ Partial Public Class frmSniperOpts
                 y += 20
             End If
         Next
+        g.Dispose()
         picPalette.Image = bmSwatch
     End Sub
 

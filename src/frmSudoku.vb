@@ -511,10 +511,10 @@ Public Class frmSudoku
     ''' difficulty is a row index 0-3 into the trial seed table. A seed of 0 leaves the choice of
     ''' puzzle to Sud. A nonzero seed lets both linked players generate from the same input.
     ''' </summary>
-    Private Sub NewPuzzle(Optional ByVal difficulty As Int16 = 0, Optional ByVal seed As Long = 0)
+    Private Function NewPuzzle(Optional ByVal difficulty As Int16 = 0, Optional ByVal seed As Long = 0) As Boolean
 
         'first ask user if they really want to create new puzzle
-        If Not OKToStartNew() Then Return
+        If Not OKToStartNew() Then Return False
 
         ShowMessage("Preparing game ...", False)
         Application.DoEvents()
@@ -534,8 +534,10 @@ Public Class frmSudoku
         End If
 
         If Not Sud.GenerateNew(difficulty, seed) Then
+            busyGeneratingPuzzle = False
+            BotTimer.Enabled = False
             MsgBox("Problem generating puzzle - please try again")
-            Exit Sub
+            Return False
         End If
 
         busyGeneratingPuzzle = False
@@ -551,13 +553,14 @@ Public Class frmSudoku
         ' sets the interval after this returns.
         NewPuzzleStarted()
         startTime = Now
+        Return True
 
-    End Sub
+    End Function
 
     ''' <summary>
-    ''' Loads a saved game. Player(0) is always the local player and Player(1) the opponent. The
-    ''' clock resumes from the saved time: with 300 saved seconds, startTime becomes five minutes
-    ''' ago.
+    ''' Loads a saved game, once OKToStartNew allows dropping the current one. Player(0) is always
+    ''' the local player and Player(1) the opponent. The clock resumes from the saved time: with
+    ''' 300 saved seconds, startTime becomes five minutes ago.
     ''' </summary>
     Private Sub LoadPuzzle(Optional ByVal fname As String = "")
 
@@ -573,6 +576,7 @@ Public Class frmSudoku
             End With
         End If
 
+        If Not OKToStartNew() Then Exit Sub
         Sud.Load(fname)
 
         NewPuzzleStarted()
@@ -654,8 +658,8 @@ Public Class frmSudoku
     End Sub
 
     ''' <summary>
-    ''' Applies val (0 erases, 1-9 enters) to currCell; opponent cells never change. In pen mode, a
-    ''' cell already holding its answer is locked and entering the same digit again erases it. A
+    ''' Applies val (0 erases, 1-9 enters) to currCell; opponent cells never change. A cell already
+    ''' holding its answer is locked, and in pen mode entering the same digit again erases it. A
     ''' nonzero entry is sent to a human peer as "4|rcv", one digit each: row 3, column 7, value 5
     ''' sends "4|375". Player is set to 0 before UpdateScores so BonusScored counts the cell as
     ''' ours.
@@ -673,6 +677,9 @@ Public Class frmSudoku
         End If
 
         If tbPencil.Pushed Then
+
+            ' A cell already holding its answer keeps it.
+            If currCell.Value = currCell.Ans Then Exit Sub
 
             'player just wants to mark possibilities, just set into the possible string
             currCell.Value = 0
@@ -811,12 +818,12 @@ Public Class frmSudoku
         ' Holds a grid row, and hides the Graphics field gr for the rest of this method.
         Dim gr As Int16
 
-        ' Column from pixel position with 26-pixel cells: X = 100 gives Int(3.85) + 1 = 4. Taps
-        ' past the ninth cell are ignored.
-        gc = Int(e.X / skinCell.Size) + 1
+        ' Column from pixel position with 26-pixel cells, less the 2-pixel bar before each block
+        ' of 80 pixels: X = 100 gives Int(98 / 26) + 1 = 4. Taps past the ninth cell are ignored.
+        gc = Int((e.X - Int(e.X / (3 * skinCell.Size + 2)) * 2) / skinCell.Size) + 1
         If gc < 1 Or gc > 9 Then Exit Sub
 
-        gr = Int(e.Y / skinCell.Size) + 1
+        gr = Int((e.Y - Int(e.Y / (3 * skinCell.Size + 2)) * 2) / skinCell.Size) + 1
         If gr < 1 Or gr > 9 Then Exit Sub
 
         If needRefresh Then PaintGrid()
@@ -1044,8 +1051,8 @@ Public Class frmSudoku
     End Sub
 
     ''' <summary>
-    ''' Regaining focus resumes only when the game was paused through tbInfo; losing focus always
-    ''' pauses.
+    ''' Regaining focus resumes only when the game was paused through tbInfo; losing focus pauses
+    ''' unless the splash screen shows.
     ''' </summary>
     Private Sub frmSudoku_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
 
@@ -1058,6 +1065,8 @@ Public Class frmSudoku
     End Sub
     Private Sub frmSudoku_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
 
+        ' As on the toolbar, there is no pausing on the splash screen.
+        If inSplashScreen Then Exit Sub
         tbInfo.Pushed = True
         PauseToggle()
 
@@ -1752,7 +1761,7 @@ Public Class frmSudoku
         Else
 
             SudBot.Name = CStr(frm.lstOpponents.SelectedItem)
-            NewPuzzle(difficulty)
+            If Not NewPuzzle(difficulty) Then Exit Sub
 
             'set bot to start solving
             SudBot.Initialize()

@@ -75,10 +75,13 @@ Public Class GameTests
         Assert.Equal(cell.Ans, cell.Value)
         Assert.Equal(0S, cell.Player)
         Assert.Equal(-2, Score(frm, "myScore"))
+        ' A pencil mark leaves a right answer in place.
+        ClickTool(frm, frm.tbPencil)
+        PressKey(frm, Keys.D5)
+        Assert.Equal(cell.Ans, cell.Value)
 
         Dim other As SudCell = EmptyCell(Board(frm))
         PressKey(frm, If(other.Col > cell.Col Or other.Row > cell.Row, Keys.Right, Keys.Down))
-        ClickTool(frm, frm.tbPencil)
         CallPrivate(frm, "picInput_MouseUp", frm, New MouseEventArgs(MouseButtons.Left, 1, 2 * 24 + 5, 5, 0))
         PressKey(frm, Keys.D5)
         Dim marked As SudCell = CType(GetField(frm, "currCell"), SudCell)
@@ -157,6 +160,10 @@ Public Class GameTests
         Assert.Equal(1S, cell.Player)
         Assert.Same(cell, GetField(frm, "prevOppCell"))
         Assert.True(Score(frm, "oppScore") >= 1)
+        Assert.True(frm.BotTimer.Enabled)
+
+        ' The link dialog left without connecting keeps the bot playing.
+        Answering(Sub() CallPrivate(frm, "mnuConnect_Click", frm, EventArgs.Empty), Sub(f As Form) CType(f, frmConnection).btnOK.PerformClick())
         Assert.True(frm.BotTimer.Enabled)
     End Sub
 

@@ -31,6 +31,11 @@ Public Class SaveLoadTests
     Public Sub QuickSave_ThenQuickLoadAfterARestart_BringsTheGameBack()
         Dim grid As String = PlayALittle()
         CallPrivate(frm, "mnuQuickSave_Click", frm, EventArgs.Empty)
+        ' Quick Load over unsaved moves asks first, and No keeps them.
+        SetField(frm, "modified", True)
+        Dim shown As List(Of String) = Answering(Sub() CallPrivate(frm, "mnuQuickLoad_Click", frm, EventArgs.Empty), Sub(f As Form) ClickButton(f, "No"))
+        Assert.Equal({"OK To End Existing Game?"}, shown)
+        Assert.True(CBool(GetField(frm, "modified")))
         Dim again As frmSudoku = StartMainForm()
         Try
             CallPrivate(again, "mnuQuickLoad_Click", again, EventArgs.Empty)
