@@ -991,8 +991,8 @@ Public Class Sudoku
 
     If numFixed <= target Then Return True
 
-    ' In symmetric mode only rows 1 to 5 are visited, and each removal takes the mirror cell
-    ' (10 - row, 10 - col) with it.
+    ' In symmetric mode only rows 1 to 4 and row 5 up to the centre are visited, and each removal
+    ' takes the mirror cell (10 - row, 10 - col) with it.
     If symmetric Then
       maxValue = 5S
     Else
@@ -1000,7 +1000,7 @@ Public Class Sudoku
     End If
 
     For row = 1S To maxValue
-      For col = 1S To 9S
+      For col = 1S To If(row = maxValue, maxValue, 9S)
         If pPuzzle(row, col).Fixed Then
 
           ' Unfix the cell (say this is a mistake), then clear out everything and try to derive the values without it

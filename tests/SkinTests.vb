@@ -76,9 +76,8 @@ Public Class SkinTests
 
         ' A transparent copy keys out the colour at the corner of the source region.
         Dim source As New Bitmap(4, 4)
-        For Each point As Point In New Point() {New Point(0, 0), New Point(1, 1), New Point(2, 2)}
-            source.SetPixel(point.X, point.Y, Color.Red)
-        Next
+        source.SetPixel(0, 0, Color.Red)
+        source.SetPixel(1, 1, Color.Red)
         source.SetPixel(3, 3, Color.Blue)
         Dim image As Bitmap = skin.GetBitmap(New Rectangle(0, 0, 4, 4), source, , , True)
         Assert.Equal(0, image.GetPixel(0, 0).A)
