@@ -229,7 +229,7 @@ Public Class frmSudoku
         'try to load skin
         If name = "" Then Exit Sub
         If Not Skin.LoadSkin(name) Then
-            MsgBox("Unable to load skin", 16)
+            MsgBox("Unable to load skin", MsgBoxStyle.Critical)
             Exit Sub
         End If
 
@@ -874,7 +874,7 @@ Public Class frmSudoku
         If System.IO.File.Exists(autoPuzzleFile) Then
             LoadPuzzle(autoPuzzleFile)
         Else
-            MsgBox("No puzzle has been saved by Quick Save", 64)
+            MsgBox("No puzzle has been saved by Quick Save", MsgBoxStyle.Information)
         End If
 
     End Sub
@@ -935,7 +935,7 @@ Public Class frmSudoku
         Dim sMess As String = "Sudoku Sniper Release 1.0"
         sMess &= vbCrLf & "(c) 2005 GALDEVIO Software"
         sMess &= vbCrLf & "www.dkmsoftware.com"
-        MsgBox(sMess, 64)
+        MsgBox(sMess, MsgBoxStyle.Information)
 
     End Sub
 
@@ -1040,9 +1040,9 @@ Public Class frmSudoku
                     cell = Sud.Grid(row, col)
                 Loop While cell.Value = cell.Ans
                 HighlightCell(cell)
-            ' KeyCode for D1-D9 is 49-57, so subtracting 48 gives 1-9.
+            ' KeyCode for D1-D9 follows D0, so subtracting Keys.D0 gives 1-9.
             Case Keys.D1, Keys.D2, Keys.D3, Keys.D4, Keys.D5, Keys.D6, Keys.D7, Keys.D8, Keys.D9
-                SetCellValue(CShort(e.KeyCode) - 48)
+                SetCellValue(e.KeyCode - Keys.D0)
             Case Keys.Back, Keys.Space, Keys.Delete
                 SetCellValue(0)
             Case Else
@@ -1317,8 +1317,8 @@ Public Class frmSudoku
 
     ''' <summary>
     ''' True when the current game may be dropped. With a human opponent or a live link it never
-    ''' asks and leaves BotTimer running. Otherwise it stops BotTimer, asking first (style 4,
-    ''' Yes/No) when there are unsaved moves.
+    ''' asks and leaves BotTimer running. Otherwise it stops BotTimer, asking first (Yes/No) when
+    ''' there are unsaved moves.
     ''' </summary>
     Private Function OKToStartNew() As Boolean
 
@@ -1331,7 +1331,7 @@ Public Class frmSudoku
             BotTimer.Enabled = False
             Return True
         Else
-            Dim ret As MsgBoxResult = MsgBox("OK To End Existing Game?", 4)
+            Dim ret As MsgBoxResult = MsgBox("OK To End Existing Game?", MsgBoxStyle.YesNo)
             If ret = MsgBoxResult.Yes Then
                 BotTimer.Enabled = False
                 Return True
@@ -1699,7 +1699,7 @@ Public Class frmSudoku
     Private Sub DisplayTrialMessage(ByVal mess As String)
 
         mess &= vbCrLf & "If you like the program, please purchase a copy at www.dkmsoftware.com"
-        MsgBox(mess, 64)
+        MsgBox(mess, MsgBoxStyle.Information)
 
     End Sub
 
