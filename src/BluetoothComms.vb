@@ -397,8 +397,6 @@ Public Class BluetoothComms
         If b(0) = 0 Then
             Return ""
         End If
-        Dim str As String = ""
-        Dim enc As System.Text.Encoding = System.Text.Encoding.UTF8
         Dim i As Short
 
         ' CShort limits b to 32768 elements. If no zero byte is found, i ends at b.Length, for
@@ -410,8 +408,7 @@ Public Class BluetoothComms
         Next
         ' For 95, 111, 102, 102, 0, ... i is 4 and the result is "_off". Bytes are decoded as
         ' UTF-8, so only ASCII characters match what Send wrote as single bytes.
-        str = enc.GetString(b, 0, i)
-        Return str
+        Return System.Text.Encoding.UTF8.GetString(b, 0, i)
 
     End Function
 

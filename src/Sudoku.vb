@@ -292,11 +292,9 @@ Public Class Sudoku
   End Sub
   Public Function Load(ByVal fname As String) As Boolean
     Dim cell As SudCell
-    Dim row As XmlElement
     Dim col As Short
     Dim xdoc As New XmlDocument
     Dim treeElement As XmlElement
-    Dim ok As Boolean
     Dim rowElement As XmlElement
     Dim row_cnt As Short
     Dim cellElement As XmlElement

@@ -98,9 +98,7 @@ Public Class SudCellList
     ''' </summary>
     Friend Function Last() As SudCell
         If MyBase.List.Count > 0 Then
-            Dim retcell As SudCell
-            retcell = CType(MyBase.List(MyBase.List.Count - 1), SudCell)
-            Return retcell
+            Return CType(MyBase.List(MyBase.List.Count - 1), SudCell)
         End If
     End Function
 End Class
@@ -183,8 +181,7 @@ Public Class SudokuBot
         pNextCell = OneLeft()
         If pNextCell Is Nothing = False Then
             ' it's a freebie!
-            timeleft = (6 - pSkillLevel) * 2
-            Return timeleft
+            Return (6 - pSkillLevel) * 2
         End If
 
         'remove solvedsofar cells

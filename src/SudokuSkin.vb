@@ -169,15 +169,12 @@ Public Class SudokuSkin
         If imgnode Is Nothing Then Return Nothing
         If imgnode.InnerText.Length = 0 Then Return Nothing
 
-        Dim basestr As String = imgnode.InnerText
         ' Malformed Base64 throws here. When reached from LoadSkin, the error is reported there as
         ' a failed load.
-        Dim bytes() As Byte = Convert.FromBase64String(basestr)
+        Dim bytes() As Byte = Convert.FromBase64String(imgnode.InnerText)
         ' The stream is left open because a Bitmap built from a stream keeps reading from it for
         ' the bitmap's whole lifetime.
-        Dim s As New MemoryStream(bytes)
-        Dim bm As New Bitmap(CType(s, Stream))
-        Return bm
+        Return New Bitmap(New MemoryStream(bytes))
     End Function
     Private Function LoadImageFromFile(ByVal src As String) As Bitmap
         ' Returns Nothing for an empty src or a file that does not exist.
@@ -244,8 +241,7 @@ Public Class SudokuSkin
         ret &= "</SudokuSkin>"
         ' Attributes are built with single quotes and every ' then becomes ", so values written
         ' here must not contain either quote character.
-        Dim newret As String = ret.Replace("'"c, """"c)
-        Return newret
+        Return ret.Replace("'"c, """"c)
     End Function
 
 End Class
@@ -479,8 +475,7 @@ Public Class SkinCanvas
 
         ' Same quote conversion as SudokuSkin.XML, so names and values must not contain quote
         ' characters.
-        Dim newret As String = ret.Replace("'"c, """"c)
-        Return newret
+        Return ret.Replace("'"c, """"c)
     End Function
 End Class
 ''' <summary>

@@ -81,7 +81,7 @@ Public Class frmConnection
         BT.Connect(Convert.ToInt16(tInPort.Value), Convert.ToInt16(tOutPort.Value))
         Application.DoEvents()
         ' Right after Connect, this normally reads "Waiting".
-        labStatus.Text = CType(BT.Status, BluetoothComms.ConnectStatus).ToString
+        labStatus.Text = BT.Status.ToString
         btnConnect.Enabled = False
         btnDisconnect.Enabled = True
         Timer.Interval = 2000
@@ -102,7 +102,7 @@ Public Class frmConnection
         btnConnect.Enabled = True
         btnDisconnect.Enabled = False
         Application.DoEvents()
-        labStatus.Text = CType(BT.Status, BluetoothComms.ConnectStatus).ToString
+        labStatus.Text = BT.Status.ToString
     End Sub
 
     ''' <summary>
@@ -119,8 +119,8 @@ Public Class frmConnection
                     ByVal e As System.EventArgs) Handles Timer.Tick
         ' labStatus starts empty, so the first tick always updates. The buttons change only when
         ' the shown text differs from Status.
-        If labStatus.Text <> CType(BT.Status, BluetoothComms.ConnectStatus).ToString Then
-            labStatus.Text = CType(BT.Status, BluetoothComms.ConnectStatus).ToString
+        If labStatus.Text <> BT.Status.ToString Then
+            labStatus.Text = BT.Status.ToString
             ' Waiting counts as not disconnected, so Disconnect stays available while waiting and
             ' after a remote LOGOFF.
             btnConnect.Enabled = BT.Status = BluetoothComms.ConnectStatus.Disconnected
@@ -155,11 +155,10 @@ Public Class frmConnection
     ''' but here is my brute force way.
     ''' </remarks>
     Private Sub btnHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHelp.Click
-        Dim p As New Process
-        Dim p0 As String = System.IO.Path.GetDirectoryName( _
+        Dim appPath As String = System.IO.Path.GetDirectoryName( _
                            System.Reflection.Assembly.GetExecutingAssembly.Location)
         ' The "#human" fragment opens the help page at that anchor.
-        Process.CreateProc("Iexplore.exe", p0 & "\SudokuSniperHelp.htm#human", Nothing)
+        Process.CreateProc("Iexplore.exe", appPath & "\SudokuSniperHelp.htm#human", Nothing)
     End Sub
 
 #End Region

@@ -1209,10 +1209,7 @@ Public Class frmSudoku
 
     Private Sub ShowHelp()
 
-        Dim p As New Process
-        Dim param As String = appPath + "\SudokuSniperHelp.htm"
-        Dim path As String = "Iexplore.exe"
-        Process.CreateProc(path, param, Nothing)
+        Process.CreateProc("Iexplore.exe", appPath + "\SudokuSniperHelp.htm", Nothing)
 
     End Sub
 
@@ -1417,7 +1414,7 @@ Public Class frmSudoku
         'Version etc
 
         grFont = New Font("Tahoma", 9, FontStyle.Regular)
-        sTitle = "Release " & CStr(RELEASE)
+        sTitle = "Release " & RELEASE
         gr.DrawString(sTitle, grFont, txBrush, 80, 200)
 
         gr.DrawString("Copyright 2005 GALDEVIO Software", grFont, txBrush, 40, 215)
