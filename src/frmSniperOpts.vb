@@ -19,38 +19,38 @@ Partial Public Class frmSniperOpts
 
     Private Sub frmSniperOpts_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim i, x, y As Int16
-        Dim paletter() As Color
+        Dim palette() As Color
 
         If lstPuzzleLevel.SelectedIndex <= 0 Then lstPuzzleLevel.SelectedIndex = 0
         If lstOpponents.SelectedIndex < 0 Then lstOpponents.SelectedIndex = 0
 
-        ReDim paletter(19)
-        paletter(0) = Color.SteelBlue
-        paletter(1) = Color.Green
-        paletter(2) = Color.Magenta
-        paletter(3) = Color.Indigo
-        paletter(4) = Color.Brown
-        paletter(5) = Color.HotPink
-        paletter(6) = Color.Turquoise
-        paletter(7) = Color.Salmon
-        paletter(8) = Color.Purple
-        paletter(9) = Color.Teal
-        paletter(10) = Color.Navy
-        paletter(11) = Color.Olive
-        paletter(12) = Color.Maroon
-        paletter(13) = Color.Chocolate
-        paletter(14) = Color.DarkOrange
-        paletter(15) = Color.Goldenrod
-        paletter(16) = Color.YellowGreen
-        paletter(17) = Color.Violet
-        paletter(18) = Color.Gray
-        paletter(19) = Color.RosyBrown
+        ReDim palette(19)
+        palette(0) = Color.SteelBlue
+        palette(1) = Color.Green
+        palette(2) = Color.Magenta
+        palette(3) = Color.Indigo
+        palette(4) = Color.Brown
+        palette(5) = Color.HotPink
+        palette(6) = Color.Turquoise
+        palette(7) = Color.Salmon
+        palette(8) = Color.Purple
+        palette(9) = Color.Teal
+        palette(10) = Color.Navy
+        palette(11) = Color.Olive
+        palette(12) = Color.Maroon
+        palette(13) = Color.Chocolate
+        palette(14) = Color.DarkOrange
+        palette(15) = Color.Goldenrod
+        palette(16) = Color.YellowGreen
+        palette(17) = Color.Violet
+        palette(18) = Color.Gray
+        palette(19) = Color.RosyBrown
         bmSwatch = New Bitmap(picPalette.Width, picPalette.Height)
         Dim g As Graphics = Graphics.FromImage(bmSwatch)
         x = 0
         y = 0
-        For i = 0 To paletter.GetUpperBound(0)
-            Dim brush As New SolidBrush(paletter(i))
+        For i = 0 To palette.GetUpperBound(0)
+            Dim brush As New SolidBrush(palette(i))
             g.FillRectangle(brush, x, y, 20, 20)
             brush.Dispose()
             x += 20

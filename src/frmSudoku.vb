@@ -281,27 +281,27 @@ Public Class frmSudoku
 
         gr.Clear(skinGrid.Cells.BackColor)
 
-        Dim Col2x, Col2y As Int16
-        Dim thickRect2x, thickRect4x, thickRect7x As Rectangle
+        Dim lineX, lineY As Int16
+        Dim thickRect, thickRect4x, thickRect7x As Rectangle
         Dim grPenTemp As Pen
 
-        ' Vertical lines. Col2x advances one cell per step, plus 2 extra pixels at each block
+        ' Vertical lines. lineX advances one cell per step, plus 2 extra pixels at each block
         ' boundary (i = 3 and 6), where a 3-pixel bar replaces the thin line. With 26-pixel cells
         ' the first bar covers x 78-80 and column 4 starts at 81, matching the formula in
         ' PaintCell.
         For i = 0 To 9
 
             If i = 3 Or i = 6 Then
-                Col2x = Col2x + 1
+                lineX = lineX + 1
                 ' Only recorded here. The bars are filled after the horizontal pass so they lie
                 ' over the horizontal lines.
-                thickRect2x = New Rectangle(Col2x - 1, 0, 3, bm.Height)
+                thickRect = New Rectangle(lineX - 1, 0, 3, bm.Height)
                 If i = 3 Then
-                    thickRect4x = thickRect2x
+                    thickRect4x = thickRect
                 Else
-                    thickRect7x = thickRect2x
+                    thickRect7x = thickRect
                 End If
-                Col2x = Col2x + 1
+                lineX = lineX + 1
 
             Else
                 If i = 0 Or i = 9 Then
@@ -309,20 +309,20 @@ Public Class frmSudoku
                 Else
                     grPenTemp = grPen
                 End If
-                gr.DrawLine(grPenTemp, Col2x, 0, Col2x, bm.Height)
+                gr.DrawLine(grPenTemp, lineX, 0, lineX, bm.Height)
 
             End If
 
-            Col2x += skinCell.Size
+            lineX += skinCell.Size
 
         Next
 
         ' Horizontal lines use the same spacing, but their thick bars are filled at once.
         For i = 0 To 9
             If i = 3 Or i = 6 Then
-                Col2y += 1
-                gr.FillRectangle(txBrush, 0, Col2y - 1, bm.Width, 3)
-                Col2y += 1
+                lineY += 1
+                gr.FillRectangle(txBrush, 0, lineY - 1, bm.Width, 3)
+                lineY += 1
 
             Else
                 If i = 0 Or i = 9 Then
@@ -330,10 +330,10 @@ Public Class frmSudoku
                 Else
                     grPenTemp = grPen
                 End If
-                gr.DrawLine(grPenTemp, 1, Col2y, bm.Width - 3, Col2y)
+                gr.DrawLine(grPenTemp, 1, lineY, bm.Width - 3, lineY)
             End If
 
-            Col2y += skinCell.Size
+            lineY += skinCell.Size
 
         Next
 
@@ -814,17 +814,16 @@ Public Class frmSudoku
         End If
 
         'grid coordinate
-        Dim gc As Int16
-        ' Holds a grid row, and hides the Graphics field gr for the rest of this method.
-        Dim gr As Int16
+        Dim gridCol As Int16
+        Dim gridRow As Int16
 
         ' Column from pixel position with 26-pixel cells, less the 2-pixel bar before each block
         ' of 80 pixels: X = 100 gives Int(98 / 26) + 1 = 4. Taps past the ninth cell are ignored.
-        gc = Int((e.X - Int(e.X / (3 * skinCell.Size + 2)) * 2) / skinCell.Size) + 1
-        If gc < 1 Or gc > 9 Then Exit Sub
+        gridCol = Int((e.X - Int(e.X / (3 * skinCell.Size + 2)) * 2) / skinCell.Size) + 1
+        If gridCol < 1 Or gridCol > 9 Then Exit Sub
 
-        gr = Int((e.Y - Int(e.Y / (3 * skinCell.Size + 2)) * 2) / skinCell.Size) + 1
-        If gr < 1 Or gr > 9 Then Exit Sub
+        gridRow = Int((e.Y - Int(e.Y / (3 * skinCell.Size + 2)) * 2) / skinCell.Size) + 1
+        If gridRow < 1 Or gridRow > 9 Then Exit Sub
 
         If needRefresh Then PaintGrid()
         ShowInputPanel()
@@ -833,13 +832,13 @@ Public Class frmSudoku
         ' plain = find correct cell, press appropriate input panel num
         ' activeNum = select correct cell and automatically insert active num there - without needing to press input panel
         If activeNumberMode Then
-            Dim cell As SudCell = Sud.Grid(gr, gc)
+            Dim cell As SudCell = Sud.Grid(gridRow, gridCol)
             ' Fixed cells are skipped here; other cells go through SetCellValue's own checks.
             If cell.Fixed Then Return
             currCell = cell
             SetCellValue(activeNumber)
         Else
-            HighlightCell(Sud.Grid(gr, gc))
+            HighlightCell(Sud.Grid(gridRow, gridCol))
         End If
 
     End Sub
