@@ -247,10 +247,7 @@ Public Class frmSudoku
 
         'recreate the input panel
         CreateInputPanel()
-        Dim skinMess As SkinMessage = Skin.Canvas.Message
-        panBottom.BackColor = skinMess.BackColor
-
-        skinMess = Nothing
+        panBottom.BackColor = Skin.Canvas.Message.BackColor
 
         'apply changes to grid
         If Not (inSplashScreen) Then
@@ -424,8 +421,7 @@ Public Class frmSudoku
 
         Else
 
-            Dim val As Int16 = cell.Value
-            sKey = val.ToString
+            sKey = cell.Value.ToString
             ' A value of 0 means empty and draws nothing.
             If sKey = "0" Then sKey = ""
 
@@ -1710,7 +1706,6 @@ Public Class frmSudoku
         modified = False
 
         'Show Start New Game
-        Dim botCount As Int16
         Dim frm As New frmSniperOpts()
 
         frm.tMyColor.Text = XMLFunctions.ColorToString(skinCell.InputColor)
@@ -1718,7 +1713,6 @@ Public Class frmSudoku
         frm.tBotColor.Text = XMLFunctions.ColorToString(skinCell.OpponentColor)
         frm.tBotColor.BackColor = skinCell.OpponentColor
         frm.lstPuzzleLevel.SelectedIndex = difficulty
-        botCount = frm.lstOpponents.Items.Count
 
         If BT.Status = BluetoothComms.ConnectStatus.Connected Then
             frm.lstOpponents.Visible = False
@@ -1885,8 +1879,7 @@ Public Class frmSudoku
 
         End If
 
-        Dim val As Int16 = cell.Value
-        sKey = val.ToString
+        sKey = cell.Value.ToString
         If sKey = "0" Then sKey = ""
 
         If paintRed And Not hilite Then
