@@ -672,10 +672,10 @@ Public Class frmSudoku
             PlaySound.PlayWavResource("clicker.wav")
         End If
 
-        If tbPencil.Pushed Then
+        'See if already done right
+        If currCell.Value = currCell.Ans Then Exit Sub
 
-            ' A cell already holding its answer keeps it.
-            If currCell.Value = currCell.Ans Then Exit Sub
+        If tbPencil.Pushed Then
 
             'player just wants to mark possibilities, just set into the possible string
             currCell.Value = 0
@@ -695,9 +695,6 @@ Public Class frmSudoku
             HighlightCell(currCell, False)
 
         Else
-            'See if already done right
-            If currCell.Value = currCell.Ans Then Exit Sub
-
             'If there is a current value, then make it 0 and exit sub
             If currCell.Value = val Then val = 0
 
